@@ -1,0 +1,48 @@
+Imports Microsoft.Office.Interop
+Imports DEBUG = System.Diagnostics.Debug
+
+
+Module MAddEHToWordMacro
+    ''' <summary>
+    ''' Same steps as Module1.Main, except that a missing VBE does not always stop the run.
+    ''' </summary>
+    Sub AddEHToWordMacro()
+        Try
+            Dim Recorder As New OfficeProgrammingHelper.Addin.OfficeSharedAddin
+            Dim wordApp As Word.Application = Nothing
+            Try
+                ' GetObject throws when no Word instance is running; the empty Catch turns that
+                ' into Nothing.
+                wordApp = GetObject(, "Word.Application")
+            Catch
+            End Try
+            If wordApp Is Nothing Then
+                MsgBox("Please open microsoft word and select a code modlue to add error handler to it", MsgBoxStyle.OkOnly) : Exit Sub
+
+            End If
+            If wordApp Is Nothing Then
+                If _ErrMsg.DebugInVisualStudio Then Stop
+                Exit Sub
+            End If
+            If wordApp.ShowVisualBasicEditor = False Then wordApp.ShowVisualBasicEditor = True
+            Dim N As String = wordApp.Name
+            Dim V As String = wordApp.Version
+            Dim vbe As Microsoft.Vbe.Interop.VBE = wordApp.VBE
+            ' This stops only when debugging in Visual Studio; otherwise the run goes on and the
+            ' check below skips adding the handler.
+            If vbe Is Nothing Then If _ErrMsg.DebugInVisualStudio Then Stop
+            Recorder.IgnoreControl = True
+            Recorder.OnConnection(wordApp, Extensibility.ext_ConnectMode.ext_cm_External, Nothing, Nothing)
+            Dim mc = Recorder.VBAAddin
+            If mc IsNot Nothing Then
+                If _ErrMsg.DebugInVisualStudio Then Stop
+                ' Index 1 is the first pane; with no open panes no module is changed.
+                If vbe IsNot Nothing Then If vbe.CodePanes.Count > 0 Then mc.AddErrorHandler(vbe.CodePanes.Item(1).CodeModule, True)
+
+            End If
+        Catch ex As Exception
+            If _ErrMsg.ErrMsg(ex) Then Stop
+        End Try
+
+    End Sub
+End Module

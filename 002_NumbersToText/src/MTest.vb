@@ -1,0 +1,11 @@
+Module MTest
+    Sub main()
+        Try
+            Dim tmr As New NumberToArabicWords
+            ' Halts in the debugger only when _ErrMsg.DebugInVisualStudio returns True.
+            If _ErrMsg.DebugInVisualStudio Then Stop
+        Catch ex As Exception
+            If _ErrMsg.ErrMsg(ex) Then Stop
+        End Try
+    End Sub
+End Module
