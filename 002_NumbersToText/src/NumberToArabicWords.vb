@@ -71,6 +71,7 @@ Public Class NumberToArabicWords
             ' after the scale word.
             Dim AddUnit As Boolean = (String.IsNullOrEmpty(Unit) OrElse HasRemainder)
             Dim Remainder As UInt32 = GetDigitsFromNumber(Number, GroupLevel, 3)
+            If Remainder = 0 Then Return ""
             Dim Remainder99 As Byte = GetDigitsFromNumber(Remainder, 0, 2)
             Dim vSingularity As Singularity
             ' Count class for the scale word: 1 and 11 to 99 are singular, 2 is dual, and 0 and 3
@@ -174,6 +175,7 @@ Public Class NumberToArabicWords
     Public Overrides Function ConvertToWords(ByVal Number As Double) As String
         Try
             If Number = 0 Then Return NullText
+            If Number < 0 Then Return NegativeText & " " & ConvertToWords(Math.Abs(Number))
             Dim IntegerPart As UInt32 = GetIntergerValue(Number)
             Dim Words As String = ""
             If (Not String.IsNullOrEmpty(PrefixText)) Then Words &= PrefixText & " "
@@ -416,7 +418,7 @@ Public Class NumberToArabicWords
                 Case 0
                     FarOfUnitScaleNumbers = "مائةً"
                 Case Else
-                    FarOfUnitScaleNumbers = ScaleNumbers(GroupLevel) & "اً"
+                    FarOfUnitScaleNumbers = ScaleNumbers(GroupLevel).TrimEnd("َ"c) & "اً"
             End Select
         Catch ex As Exception
             If _ErrMsg.ErrMsg(ex) Then Stop

@@ -73,7 +73,7 @@ Public Class NumberToWords
                 Case 0 To 13, 15
                     Return aryNumbers(Index)
                 Case 14, 16 To 19
-                    Return aryNumbers(Index - 10) & "teen"
+                    Return aryNumbers(Index - 10).TrimEnd("t"c) & "teen"
                 Case Else
                     Throw New InvalidOperationException()
             End Select
@@ -95,7 +95,7 @@ Public Class NumberToWords
                 Case 1 To 5
                     Return aryNumbers(Index)
                 Case 6 To 9
-                    Return SmallNumbers(Index) & "ty"
+                    Return SmallNumbers(Index).TrimEnd("t"c) & "ty"
                 Case Else
                     If Index >= 0 AndAlso Index < aryNumbers.GetUpperBound(0) Then
                         Return aryNumbers(Index)
@@ -161,7 +161,7 @@ Public Class NumberToWords
         Try
             If Number < 0 Then Number = Math.Abs(Number)
             If GroupLevel = -1 AndAlso DecimalPlace < Digits Then Digits = DecimalPlace
-            Return CUInt(Math.Truncate(Number / (10 ^ (3 * GroupLevel)) Mod (10 ^ Digits)))
+            Return CUInt(Math.Truncate(Number / (10 ^ (3 * Math.Max(GroupLevel, 0))) Mod (10 ^ Digits)))
         Catch ex As Exception
             If _ErrMsg.ErrMsg(ex) Then Stop
             Return 0 'should not run this line
