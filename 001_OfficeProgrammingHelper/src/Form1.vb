@@ -121,6 +121,7 @@ Class Form1
                 Case "i", "r"
                     CommandAction = cmdRegister
             End Select
+            RunCommand = CommandAction & " " & DLL
 
             ' Only the first instance redirects Console output into OutputTextBox.
             If Not SecondInstance Then
@@ -247,7 +248,7 @@ Class Form1
             ' "?" lines are prerequisite checks: MS Office, PIA, VBA or Ex. Tabs, spaces and "?"
             ' are trimmed first, and unknown names are ignored.
             If vDLL.StartsWith("?") Then ' request
-                Dim Req = vDLL.Trim(ChrW(9) & " ?")
+                Dim Req = vDLL.Trim((ChrW(9) & " ?").ToCharArray)
                 Select Case Req
                     Case "MS Office"
                         Console.Write("MS Office")
@@ -295,17 +296,18 @@ Class Form1
                 Dim ProgId = If(UBound(DLLInfo) >= 1, DLLInfo(1), "")
                 Dim DirToSearch = ""
                 DirToSearch = IO.Path.GetDirectoryName(DLLName)
-                ' A bare file name is resolved against ReleaseStartupPath. A name containing "\"
-                ' is used as given.
+                ' A bare file name is resolved against ReleaseStartupPath. A name containing "\" or
+                ' "/" is used as given.
                 If String.IsNullOrEmpty(DirToSearch) Then
                     dlldir = ReleaseStartupPath & "\"
                 Else
                     dlldir = DirToSearch & "\"
                 End If
-                ' The direction comes from RunCommand's prefix, not from CommandAction.
+                ' The direction comes from RunCommand's prefix.
                 Dim IsUnregister = RunCommand.StartsWith(cmdUnregister)
                 If DLLName Is Nothing Then DLLName = ""
-                Dim DllPath = If(DLLName.Contains("\"), DLLName, dlldir & DLLName)
+                Dim DllPath = If(DLLName.Contains("\") OrElse DLLName.Contains("/"), DLLName, dlldir & DLLName)
+                DllPath = DllPath.Replace("\"c, IO.Path.DirectorySeparatorChar) ' so this program's own path equals Application.ExecutablePath
                 ' Paths containing "Interop" are never registered or unregistered.
                 If Not String.IsNullOrEmpty(DllPath) AndAlso
                     Not DllPath.Contains("Interop") AndAlso

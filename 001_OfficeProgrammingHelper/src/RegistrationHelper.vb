@@ -1125,10 +1125,10 @@ Public Class RegistrationHelper
         End If
         'First try to load the file specified file path
         Try
-            ' Any text without a leading drive letter and colon is treated as a file name next
-            ' to this tool's own assembly. For example, "My.dll" becomes "<tool
+            ' Any text without a leading drive letter and colon or a leading slash is treated as a
+            ' file name next to this tool's own assembly. For example, "My.dll" becomes "<tool
             ' folder>\My.dll".
-            If Not Regex.IsMatch(asmFile, "^\w:") Then
+            If Not Regex.IsMatch(asmFile, "^(\w:|[\\/])") Then
                 vAssemblyToRegister = Assembly.LoadFile(Path.GetDirectoryName(GetType(RegistrationHelper).Assembly.Location) + "\" + asmFile)
             Else
                 vAssemblyToRegister = Assembly.LoadFile(asmFile)

@@ -26,5 +26,6 @@ Public Class TextBoxWriter
 
     Public Overrides Sub Write(ByVal value As String)
         _TextBox.AppendText(value)
+        _TextBox.Refresh() ' shows at once, also while the program waits for a key on the terminal
     End Sub
 End Class

@@ -107,6 +107,7 @@ Imports System.Windows.Forms
             End Try
         End Get
         Set(value As String)
+            SettingSave(Key, value, Section)
         End Set
     End Property
     ' Same as Setting(Key, Section, DefaultValue)

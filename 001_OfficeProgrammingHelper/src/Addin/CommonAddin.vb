@@ -64,6 +64,8 @@ Public Class OfficeSharedAddin
 	End Sub
 
 	Private Sub BootAddin()
+		_VBAAddin = New VBAAddin
+		If Not IgnoreControl Then _VBAAddin.OnConnection(Application.VBE, Extensibility.ext_ConnectMode.ext_cm_External, Nothing, Nothing)
 	End Sub
 
 	Protected Overrides Sub OnDisconnection(ByVal RemoveMode As Extensibility.ext_DisconnectMode, ByRef custom As System.Array)
@@ -104,6 +106,7 @@ Public Class OfficeSharedAddin
 				If vApplication Is Nothing Then
 					ErrMsg("OfficeProgrammingHelper OfficeSharedAddin OnConnection vApplication Is Nothing", False, "", False)
 				End If
+				BootAddin()
 			Catch ex As Exception
 				ErrMsg(ex)
 			End Try

@@ -111,7 +111,7 @@ Namespace Addin
                 ' When GetProcedures returns Nothing, this For Each throws, and the Catch below
                 ' returns the module text unchanged.
                 For Each Procedure As String In Procedures
-                    Dim i As String = AddErrorHandlerToProcedure(ModuleOrClassName, Procedure)
+                    Dim i As String = If(Procedure = "", "", AddErrorHandlerToProcedure(ModuleOrClassName, Procedure))
                     ' "-" is the failure result of AddErrorHandlerToProcedure. A single failing
                     ' procedure leaves the whole module unchanged.
                     If i = "-" Then Return ModuleOrClassText
@@ -121,7 +121,7 @@ Namespace Addin
                 ' The string is used as a character set, so any trailing spaces, CR and LF are
                 ' removed. AddErrorHandler trims the old text the same way so that the two compare
                 ' equal.
-                Return sReturn.TrimEnd(" " & vbCrLf)
+                Return sReturn.TrimEnd((" " & vbCrLf).ToCharArray)
             Catch ex As Exception
                 If _ErrMsg.ErrMsg(ex) Then Stop
             End Try
@@ -224,11 +224,11 @@ Namespace Addin
                 Dim CodeG As Group = ProcedureMatch.Groups("Code")
 
                 If CodeG Is Nothing OrElse String.IsNullOrEmpty(CodeG.Value) Then
-                    Return ProcedureMatch.Groups("Pre").Value
+                    Return sInputPre
                 End If
 
                 If ExHCodeG Is Nothing OrElse String.IsNullOrEmpty(ExHCodeG.Value) Then
-                    Return ProcedureMatch.Groups("Pre").Value
+                    Return sInputPre
                 End If
 
                 Dim sExitProcedure As String = "Exit " & ProcedureMatch.Groups("Type").Value
@@ -457,7 +457,7 @@ Namespace Addin
                 CodeString = ""
                 If ProcedureMatch.Groups("Pre") IsNot Nothing AndAlso _
                     Not String.IsNullOrEmpty(ProcedureMatch.Groups("Pre").Value) Then
-                    CodeString = ProcedureMatch.Groups("Pre").Value & vbNewLine
+                    CodeString = ProcedureMatch.Groups("Pre").Value
                 End If
                 CodeString &= ProcedureMatch.Groups("Declaration").Value & vbNewLine & _
         Join(ActiveLines, vbNewLine) & vbNewLine & _
@@ -514,7 +514,7 @@ Namespace Addin
                 If VBProject Is Nothing Then Exit Sub
                 For Each Component As Object In VBProject.VBComponents
                     Try
-                        Dim CodeModule As CodeModule = CType(Component, CodePane).CodeModule
+                        Dim CodeModule As CodeModule = CType(Component, VBComponent).CodeModule
 
                         _ErrMsg.ErrMsg("m02", False, "", False)
                         AddErrorHandler(CodeModule, False)
@@ -548,9 +548,9 @@ Namespace Addin
                 If CodeModule Is Nothing Then CodeModule = CodePane.CodeModule
 
                 Dim OldCode As String = _
-                    CodeModuleText(CodeModule).TrimEnd(" " & vbCrLf)
+                    CodeModuleText(CodeModule).TrimEnd((" " & vbCrLf).ToCharArray)
                 Dim NewCode As String = AddErrorHandlerToModuleOrClass(CodeModule.Name, OldCode)
-                If bShowMsg Then
+                If bShowMsg OrElse OldCode <> NewCode Then
                     If OldCode = NewCode Then
                         MsgBox("No Change")
                     Else
@@ -558,7 +558,7 @@ Namespace Addin
                         ' NewCode is inserted.
                         CodeModule.DeleteLines(1, CodeModule.CountOfLines)
                         CodeModule.InsertLines(1, NewCode)
-                        MsgBox("Done")
+                        If bShowMsg Then MsgBox("Done")
                     End If
                 End If
             Catch ex As Exception
