@@ -12,7 +12,6 @@ End Class
 ''' The encodings VBAText names; each member's value is its own code page, so any other number can
 ''' stand for a Windows code page.
 ''' </summary>
-<ComVisible(True)> _
 Public Enum VBATextEncoding
     _UTF16 = 1200
     _UTF32 = 12000
@@ -24,7 +23,6 @@ End Enum
 ''' <summary>
 ''' The numbers of System.Windows.Forms.TextDataFormat.
 ''' </summary>
-<ComVisible(True)> _
 Public Enum VBATextDataFormat
     Text = 0
     UnicodeText = 1
