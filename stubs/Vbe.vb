@@ -58,13 +58,19 @@ Namespace Microsoft.Vbe.Interop
         End Sub
 
         ''' <summary>
-        ''' Reads a module file: the Attribute lines are the module's header (VB_Name names it), the
-        ''' rest is its code.
+        ''' Reads a module file: the Attribute lines and a class file's VERSION ... END block are the
+        ''' module's header (VB_Name names it), the rest is its code.
         ''' </summary>
         Public Function Import(FileName As String) As VBComponent
             Dim Name As String = Path.GetFileNameWithoutExtension(FileName)
             Dim Code As New List(Of String)
+            Dim InHeader As Boolean = False
             For Each Line As String In File.ReadAllLines(FileName)
+                If Code.Count = 0 AndAlso Line.StartsWith("VERSION ", StringComparison.OrdinalIgnoreCase) Then InHeader = True
+                If InHeader Then
+                    InHeader = Not String.Equals(Line, "END", StringComparison.OrdinalIgnoreCase)
+                    Continue For
+                End If
                 Dim NameMatch As Match = Regex.Match(Line, "^Attribute\s+VB_Name\s*=\s*""(.*)""", RegexOptions.IgnoreCase)
                 If NameMatch.Success Then
                     Name = NameMatch.Groups(1).Value

@@ -84,7 +84,8 @@ Public Class AddinTests
             "ElseIf i = 1 Then", "With Me", ".x = 1", "End With", "Else", "Do", "Loop", "End If", "Next i", "Retry:", "End Function"))
     End Sub
 
-    ' An existing "On Error GoTo EH" handler is renamed and filled in, not doubled; a stale report is renamed.
+    ' An existing "On Error GoTo EH" handler is renamed and filled in, not doubled; a stale report is renamed;
+    ' a longer label is kept whole; a procedure marked 'NEH is left as it is.
     <Fact>
     Public Sub ExistingHandlerKeptAndFilledIn()
         Dim Expected As String() = {"Sub S()", "        On Error GoTo ErrorHandler", "11      x = 1", "        Exit Sub"}
@@ -92,6 +93,10 @@ Public Class AddinTests
                      Rewrite("Sub S()", "On Error GoTo EH", "x = 1", "Exit Sub", "EH:", "MsgBox Err.Description", "End Sub"))
         Assert.Equal(Expected.Concat({"ErrorHandler:", "        Debug.Assert False", Handler("S")(3), Handler("S")(1), "End Sub"}),
                      Rewrite("Sub S()", "On Error GoTo EH", "x = 1", "Exit Sub", "EH:", "Debug.Print ""Error in: Old.S."" & Erl", "End Sub"))
+        Dim Longer As String() = Rewrite("Sub S()", "On Error GoTo EHandler", "x = 1", "Exit Sub", "EHandler:", "MsgBox Err.Description", "End Sub")
+        Assert.Contains("        On Error GoTo EHandler", Longer)
+        Assert.Contains("EHandler:", Longer)
+        Assert.Equal({"Sub N() 'No Error Handler", "x = 1", "End Sub"}, Rewrite("Sub N() 'NEH", "x = 1", "End Sub"))
     End Sub
 
     <Theory>

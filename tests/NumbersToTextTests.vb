@@ -38,6 +38,7 @@ Public Class NumbersToTextTests
     <InlineData(False, 88, "just eighty eight USDs only")>
     <InlineData(True, 1000005, "فقط مليوناً وخمس ليراتٍ سوريةٍ لا غير")>
     <InlineData(True, -7, "سالب فقط سبع ليراتٍ سوريةٍ لا غير")>
+    <InlineData(True, 20, "فقط عشرين ليرةٍ سوريةٍ لا غير")>
     Public Sub Slips(Arabic As Boolean, N As Double, Expected As String)
         Dim W As NumberToWords = If(Arabic, New NumberToArabicWords, New NumberToWords)
         Assert.Equal(Expected, W.ConvertToWords(N))

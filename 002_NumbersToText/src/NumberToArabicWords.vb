@@ -116,7 +116,7 @@ Public Class NumberToArabicWords
                 Case 20 To 99
                     Dim Units As Byte = Remainder99 Mod 10
                     Dim TensInByd As Byte = CByte(Math.Truncate(Remainder99 / 10))
-                    Dim UnitsTensText As String = SmallNumbers(Units, UnitIsFemale)
+                    Dim UnitsTensText As String = If(Units = 0, "", SmallNumbers(Units, UnitIsFemale))
                     UnitsTensText = JoinWithAnd(UnitsTensText, Me.Tens(TensInByd))
                     TensAndUnits = JoinWithSpace(UnitsTensText, TensAndUnits, False)
             End Select

@@ -131,11 +131,10 @@ Namespace Addin
         Private Function AddErrorHandlerToProcedure(ByVal sCodeModuleName As String, ByVal ProcedureText As String) As String
             Try
                 ' The short forms are expanded first so the matching below only has to deal with
-                ' the long names. The 1 in the second Replace is CompareMethod.Text, which makes
-                ' that replacement case-insensitive.
+                ' the long names. Only the whole label EH is expanded; the GoTo line ignores case.
                 ProcedureText = Replace(ProcedureText, " 'NEH", " 'No Error Handler", , , CompareMethod.Binary)
-                ProcedureText = Replace(ProcedureText, "On Error GoTo EH", "On Error GoTo ErrorHandler", , , 1)
-                ProcedureText = Replace(ProcedureText, "EH:", "ErrorHandler:", , , CompareMethod.Binary)
+                ProcedureText = Regex.Replace(ProcedureText, "On Error GoTo EH\b", "On Error GoTo ErrorHandler", RegexOptions.IgnoreCase)
+                ProcedureText = Regex.Replace(ProcedureText, "\bEH:", "ErrorHandler:")
 
                 ' Without Multiline, ^ anchors to the start of the whole procedure text, so only
                 ' an On Error line that is the very first line is read here.
@@ -215,6 +214,7 @@ Namespace Addin
                     Not GoToDetect.IsMatch(sInputPre) AndAlso _
                     Not ErrThrougDetect.IsMatch(sInputPre) Then
                         If sInputPre.Contains("'No Error Handler") Then
+                            Return sInputPre
                         End If
                     End If
                 End If
