@@ -56,12 +56,20 @@ Public Class RegistrationTests
             Assert.NotNull(Registry.ClassesRoot.OpenSubKey("NumbersToText.AutoInterface"))
 
             Helper.Unregister(DllPath)
+            Dim UnReg = File.ReadAllText(Path.ChangeExtension(DllPath, ".un.reg"))
             For Each Key In NumbersToTextKeys
                 Assert.Null(Registry.ClassesRoot.OpenSubKey(Key))
+                Assert.Contains("[-HKEY_CLASSES_ROOT\" & Key & "]", UnReg, StringComparison.OrdinalIgnoreCase)
             Next
         Finally
             CleanUp(DllPath)
         End Try
+    End Sub
+
+    ' No Office here: no version at all, so Form1's "?MS Office" check asks its Y/N question.
+    <Fact>
+    Public Sub NoOfficeGivesNoVersion()
+        Assert.Equal("", New OfficeVersion().GetOfficeVersion)
     End Sub
 
     ' The add-in keys, through the .reg text that RegisterAddin's keys mirror (no version key).

@@ -22,6 +22,7 @@ Class Form1
             If IsReadyToClose OrElse Not cmdCancel.Enabled Then
                 IsClosing = True
                 Close()
+                Exit Sub
             End If
             If ctlDebugOfficeAddin.Checked Then
                 Stop
@@ -112,13 +113,13 @@ Class Form1
             Dim vSpace = RunCommand.IndexOf(" "c)
             CommandAction = RunCommand.Substring(0, vSpace)
             DLL = RunCommand.Substring(vSpace + 1).Trim
-            ' Short verbs are expanded. Full verbs pass through unchanged.
+            ' Short verbs are expanded and full verbs take their own case.
             Select Case CommandAction.ToLower
                 Case "d"
                     CommandAction = cmdDebug
-                Case "u"
+                Case "u", "unregister"
                     CommandAction = cmdUnregister
-                Case "i", "r"
+                Case "i", "r", "register"
                     CommandAction = cmdRegister
             End Select
             RunCommand = CommandAction & " " & DLL
@@ -346,8 +347,9 @@ Class Form1
                 ' path, so "...\x86\Helper.exe" becomes "...\x64\Helper.exe".
                 Dim Sp2 = ReleaseExecutablePath.Replace("x86", "x64")
                 If System.IO.File.Exists(Sp2) Then
-                    ' The relaunch command is rebuilt from the selected option, not from the
-                    ' original arguments. With no option checked, nothing is relaunched.
+                    ' The relaunch command is rebuilt from the verb and the selected option, not
+                    ' from the original arguments. With no option checked, nothing is relaunched.
+                    Dim Verb = If(RunCommand.StartsWith(cmdUnregister), cmdUnregister, cmdRegister)
                     If ctlDefaultLibrariesList.Checked Then
                         RunCommand = DefaultLibrariesList
                     ElseIf ctlOfficeProgramingHelper.Checked Then
@@ -370,8 +372,8 @@ Class Form1
                         }
                         Dim h = Me.OutputTextBox.Handle.ToInt32
                         ' This argument layout must match the parsing in New: the prefix, then the
-                        ' handle as an integer, then "*", then the command.
-                        PSI2.Arguments = cmdSecondInstance & h & "*" & RunCommand
+                        ' handle as an integer, then "*", then the verb and the library.
+                        PSI2.Arguments = cmdSecondInstance & h & "*" & Verb & " " & RunCommand
                         Dim p2 = Process.Start(PSI2)
                         ' This blocks the UI thread until the 64-bit run ends.
                         p2.WaitForExit()

@@ -210,7 +210,7 @@ Public Class OfficeVersion
 
     Friend Function GetOfficeVersion() As String
 
-        GetOfficeVersion = OfficeVerFix(OfficeVerMajor)
+        GetOfficeVersion = If(OfficeVerMajor = 0, "", OfficeVerFix(OfficeVerMajor))
 
 
     End Function

@@ -168,8 +168,8 @@ Public Class RegistrationHelper
         End Try
     End Function
     ''' <summary>
-    ''' The per-type registry keys are removed first. The cached copies and the TLB are removed
-    ''' next, and RegAsm and gacutil run last. Only the per-type results decide the returned
+    ''' The .un.reg file is written first, then the per-type registry keys are removed. The cached
+    ''' copies and the TLB are removed next, and RegAsm and gacutil run last. Only the per-type results decide the returned
     ''' value.
     ''' </summary>
     Public Function Unregister(ByVal vAssembly As Assembly) As ESuccess
@@ -177,6 +177,7 @@ Public Class RegistrationHelper
         If vTypes Is Nothing Then
             Return ESuccess.Fail
         End If
+        WriteUnregistrationEntries(vAssembly)
 
         Dim Result As ESuccess = ESuccess.Success
 
