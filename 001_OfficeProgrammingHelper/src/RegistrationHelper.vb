@@ -169,8 +169,8 @@ Public Class RegistrationHelper
     End Function
     ''' <summary>
     ''' The .un.reg file is written first, then the per-type registry keys are removed. The cached
-    ''' copies and the TLB are removed next, and RegAsm and gacutil run last. Only the per-type results decide the returned
-    ''' value.
+    ''' copies and the TLB are removed next, and RegAsm and gacutil run last. Only the per-type
+    ''' results decide the returned value.
     ''' </summary>
     Public Function Unregister(ByVal vAssembly As Assembly) As ESuccess
         Dim vTypes As IEnumerable(Of Type) = vAssembly.GetAddinsTypes
