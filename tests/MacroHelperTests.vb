@@ -36,6 +36,18 @@ Public Class MacroHelperTests
         Assert.Equal(Hebrew, t.EncodingConvertByCodePage(s1255, 1255, 65001))
     End Sub
 
+    ' DrawText through the user32 stand-in. The collection runs the finalizers of the Graphics that
+    ' GetTextHeight made, which must not end the test run.
+    <Fact>
+    Public Sub GetTextHeight_LongTextWrapsHigherThanOneLine()
+        Dim t As New VBAText(), fon As New Drawing.Font("DejaVu Sans", 10)
+        Dim nShort As Integer = t.GetTextHeight("one line", fon, 100, False)
+        Dim nLong As Integer = t.GetTextHeight(String.Join(" ", Enumerable.Repeat("word", 40)), fon, 100, False)
+        GC.Collect() : GC.WaitForPendingFinalizers()
+        Assert.InRange(nShort, 1, 1000)
+        Assert.True(nLong > nShort, nLong & " > " & nShort)
+    End Sub
+
     <Theory>
     <InlineData(VBATextEncoding._UTF8, VBATextEncoding._UTF16, Hebrew)>
     <InlineData(VBATextEncoding._UTF8, VBATextEncoding._ASCII, "???? ????")>

@@ -357,6 +357,7 @@ Public Class VBAText
             ' An nCount of -1 makes DrawText read up to the first NUL, so the appended vbNullChar
             ' ends the text and any NUL inside sText cuts the measurement there.
             DrawText(g.GetHdc(), sText & vbNullChar, -1, rc, DrawTextFormatFlag)
+            g.ReleaseHdc()
 
             GetTextHeight = (rc.Bottom - rc.Top)
         Catch ex As Exception : If _ErrMsg.ErrMsg(ex) Then Debugger.Break()

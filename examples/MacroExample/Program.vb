@@ -11,6 +11,7 @@ Module Program
 
         Console.WriteLine("Md5Hash: " & G.Text.Md5Hash(sText))
         Console.WriteLine("TrimAny(-): " & G.Text.TrimAny(sText, "-"))
+        Console.WriteLine("GetTextHeight(100): " & G.Text.GetTextHeight(sText, New Drawing.Font("DejaVu Sans", 10), 100))
         Dim s1255 As String = G.Text.EncodingConvertByCodePage(sText, 65001, 1255)
         Dim sBack As String = G.Text.EncodingConvert(s1255, 1255, 65001)
         Console.WriteLine("UTF-8 -> 1255 -> UTF-8: " & sBack & " (unchanged: " & (sBack = sText) & ")")
