@@ -43,9 +43,18 @@ Public Class MacroHelperTests
         Dim t As New VBAText(), fon As New Drawing.Font("DejaVu Sans", 10)
         Dim nShort As Integer = t.GetTextHeight("one line", fon, 100, False)
         Dim nLong As Integer = t.GetTextHeight(String.Join(" ", Enumerable.Repeat("word", 40)), fon, 100, False)
+        Dim nHebrew As Integer = t.GetTextHeight(Hebrew, fon, 100, True)
         GC.Collect() : GC.WaitForPendingFinalizers()
         Assert.InRange(nShort, 1, 1000)
         Assert.True(nLong > nShort, nLong & " > " & nShort)
+        Assert.InRange(nHebrew, 1, 1000)
+    End Sub
+
+    ' The walk starts from FindWindow with two null strings; the stand-in's desktop has no window.
+    <Fact>
+    Public Sub CaptionSearch_NoWindowGivesZero()
+        Assert.Equal(IntPtr.Zero, NativeMethods.GetHandleFromCaptionPartial("Word"))
+        Assert.Equal(IntPtr.Zero, NativeMethods.GetHandleFromCaptionStart(""))
     End Sub
 
     <Theory>

@@ -261,7 +261,7 @@ Public Class VBAText
     End Enum
     Private Declare Auto Function DrawText Lib "user32.dll" ( _
           ByVal hdc As IntPtr, _
-          ByVal lpString As String, _
+          <MarshalAs(UnmanagedType.LPTStr)> ByVal lpString As String, _
           ByVal nCount As Integer, _
           ByRef lpRect As Rectangle, _
           ByVal uFormat As Integer) As Integer

@@ -48,7 +48,7 @@ Public Module NativeMethods
     Declare Auto Function GetWindowText Lib "user32.dll" (ByVal hwnd As IntPtr,
                                                        ByVal lpString As String, ByVal cch As Integer) As Integer
     Declare Auto Function GetWindowTextLength Lib "user32.dll" (ByVal hwnd As IntPtr) As Integer
-    Declare Auto Function FindWindow Lib "user32.dll" (ByVal lpClassName As String, ByVal lpWindowTitle As String) As IntPtr 'can use without class name just pass in nothing
+    Declare Auto Function FindWindow Lib "user32.dll" (<MarshalAs(UnmanagedType.LPTStr)> ByVal lpClassName As String, <MarshalAs(UnmanagedType.LPTStr)> ByVal lpWindowTitle As String) As IntPtr 'can use without class name just pass in nothing
     Declare Auto Function FindWindow Lib "user32.dll" (ByVal lpClassName As String, ByVal zero As IntPtr) As IntPtr 'can use without class name just pass in nothing
     <DllImport("user32.dll")>
     Public Function GetWindow(ByVal hWnd As IntPtr, ByVal uCmd As UInteger) As IntPtr
