@@ -6,6 +6,7 @@ Public Class NumbersToTextTests
     Public Sub EnglishConvertToWords()
         Dim W As New NumberToWords With {.DecimalPlace = 2}
         Assert.Equal("just one thousand, two hundreds and thirty four USDs and fifty six Cents only", W.ConvertToWords(1234.56))
+        Assert.Equal("just ninety nine Cents only", W.ConvertToWords(0.999))
     End Sub
 
     ' Also the slip where the decimal part (level -1) lost its digits.
@@ -36,6 +37,8 @@ Public Class NumbersToTextTests
     <Theory>
     <InlineData(False, 18, "just eighteen USDs only")>
     <InlineData(False, 88, "just eighty eight USDs only")>
+    <InlineData(False, 5.7, "just five USDs only")>
+    <InlineData(True, 100000, "فقط مائة ألف ليرةٍ سوريةٍ لا غير")>
     <InlineData(True, 1000005, "فقط مليوناً وخمس ليراتٍ سوريةٍ لا غير")>
     <InlineData(True, -7, "سالب فقط سبع ليراتٍ سوريةٍ لا غير")>
     <InlineData(True, 20, "فقط عشرين ليرةٍ سوريةٍ لا غير")>

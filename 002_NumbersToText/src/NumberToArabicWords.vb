@@ -74,10 +74,10 @@ Public Class NumberToArabicWords
             If Remainder = 0 Then Return ""
             Dim Remainder99 As Byte = GetDigitsFromNumber(Remainder, 0, 2)
             Dim vSingularity As Singularity
-            ' Count class for the scale word: 1 and 11 to 99 are singular, 2 is dual, and 0 and 3
-            ' to 10 are plural. GetUnit puts 0 with the singular instead.
+            ' Count class for the scale word: 0 (a whole hundred), 1 and 11 to 99 are singular, 2
+            ' is dual, and 3 to 10 are plural, as in GetUnit.
             Select Case Remainder99
-                Case 1, 11 To 99
+                Case 0, 1, 11 To 99
                     vSingularity = Singularity.Singular
                 Case 2
                     vSingularity = Singularity.Dual

@@ -41,17 +41,20 @@ Public Class NumberToWords
 
 #Region "Number To Words (before conver to final words)"
     ''' <summary>
-    ''' Index 0 to 3 comes from the table; larger values add "th" to SmallNumbers, e.g. 4 gives
-    ''' "fourth".
+    ''' Index 0 to 12 comes from the table; 13 to 19 add "th" to SmallNumbers, e.g. 14 gives
+    ''' "fourteenth". Any other value throws and returns "".
     ''' </summary>
     Protected Overridable Function AdjectiveSmallNumbers(Index As Byte) As String
         Try
-            Static aryNumbers As String() = {"none", "first", "second", "third"}
+            Static aryNumbers As String() = {"none", "first", "second", "third", "fourth", "fifth", "sixth",
+                "seventh", "eighth", "ninth", "tenth", "eleventh", "twelfth"}
             Select Case Index
-                Case 0 To 3
+                Case 0 To 12
                     Return aryNumbers(Index)
-                Case Else
+                Case 13 To 19
                     Return SmallNumbers(Index) & "th"
+                Case Else
+                    Throw New InvalidOperationException()
             End Select
         Catch ex As Exception
             If _ErrMsg.ErrMsg(ex) Then Stop
@@ -328,11 +331,11 @@ Public Class NumberToWords
 #End Region
 
     ''' <summary>
-    ''' Scales the fraction by DecimalPlace and CUInt rounds it, e.g. 0.25 with DecimalPlace 2 gives
-    ''' 25.
+    ''' Scales the fraction by DecimalPlace and cuts off the rest, as GetIntergerValue does, e.g.
+    ''' 0.25 with DecimalPlace 2 gives 25 and 0.999 gives 99.
     ''' </summary>
     Protected Function GetDecimalValue(Number As Double) As UInteger
-        Return CUInt((Math.Abs(Number) Mod 1) * (10 ^ DecimalPlace))
+        Return CUInt(Math.Truncate((CDec(Math.Abs(Number)) Mod 1) * CDec(10 ^ DecimalPlace)))
     End Function
 
     ''' <summary>
