@@ -85,7 +85,7 @@ Public Class AddinTests
     End Sub
 
     ' An existing "On Error GoTo EH" handler is renamed and filled in, not doubled; a stale report is renamed;
-    ' a longer label is kept whole; a procedure marked 'NEH is left as it is.
+    ' a longer label is kept whole and filled in; a procedure marked 'NEH is left as it is.
     <Fact>
     Public Sub ExistingHandlerKeptAndFilledIn()
         Dim Expected As String() = {"Sub S()", "        On Error GoTo ErrorHandler", "11      x = 1", "        Exit Sub"}
@@ -94,8 +94,7 @@ Public Class AddinTests
         Assert.Equal(Expected.Concat({"ErrorHandler:", "        Debug.Assert False", Handler("S")(3), Handler("S")(1), "End Sub"}),
                      Rewrite("Sub S()", "On Error GoTo EH", "x = 1", "Exit Sub", "EH:", "Debug.Print ""Error in: Old.S."" & Erl", "End Sub"))
         Dim Longer As String() = Rewrite("Sub S()", "On Error GoTo EHandler", "x = 1", "Exit Sub", "EHandler:", "MsgBox Err.Description", "End Sub")
-        Assert.Contains("        On Error GoTo EHandler", Longer)
-        Assert.Contains("EHandler:", Longer)
+        Assert.Equal({"Sub S()", "        On Error GoTo EHandler", "11      x = 1", "        Exit Sub", "EHandler:"}.Concat(Handler("S").Skip(1)).Concat({"12      MsgBox Err.Description", "End Sub"}), Longer)
         Assert.Equal({"Sub N() 'No Error Handler", "x = 1", "End Sub"}, Rewrite("Sub N() 'NEH", "x = 1", "End Sub"))
     End Sub
 

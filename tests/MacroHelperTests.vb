@@ -114,6 +114,19 @@ Public Class MacroHelperTests
         Assert.Equal("", v2.SettingGet("width", Section:="Form's"))
     End Sub
 
+    ' A linked table is linked to the chosen file, whose extension may be upper case. (A file refused
+    ' shows a MsgBox, which blocks: the call runs apart, in a time limit.)
+    <Fact(Timeout:=20000)>
+    Public Async Function RefreshLink_RelinksToUpperCaseMdb() As Task
+        Dim db As DAO.Database = OpenDb("t.db", "CREATE TABLE T (n INTEGER)")
+        db.TableDefs("T").Connect = ";DATABASE=" & Path.Combine(Temp, "t.db")
+        Dim sFile As String = Path.Combine(Temp, "NEW.MDB")
+        IO.File.Create(sFile).Close()
+        Dim v As New VBADatabase(db)
+        Await Task.Run(Sub() v.RefreshLink(sFile, ""))
+        Assert.Equal(";DATABASE=" & sFile, db.TableDefs("T").Connect)
+    End Function
+
     <Theory>
     <InlineData("", "", 1)>
     <InlineData("", "n > 0 GROUP BY n", 1)>

@@ -72,6 +72,40 @@ Public Class RegistrationTests
         Assert.Equal("", New OfficeVersion().GetOfficeVersion)
     End Sub
 
+    ' Only the WOW6432Node key: 32-bit Office. Office 2010's folder (MONO_IOMAP puts the empty Program
+    ' Files folder at /): its name.
+    <Fact>
+    Public Sub OfficeBitnessAndName()
+        Const Wow = "Software\WOW6432Node\Microsoft\Office"
+        Registry.LocalMachine.CreateSubKey(Wow).Close()
+        Try
+            Assert.Equal(TriState.False, New OfficeVersion().Is64BitOffice)
+        Finally
+            Registry.LocalMachine.DeleteSubKeyTree(Wow)
+        End Try
+        Directory.CreateDirectory("/Microsoft Office/Office14")
+        Try
+            File.WriteAllText("/Microsoft Office/Office14/WINWORD.exe", "")
+            Assert.Equal("2010", New OfficeVersion().GetOfficeVersion)
+        Finally
+            Directory.Delete("/Microsoft Office", True)
+        End Try
+    End Sub
+
+    ' A class that implements the add-in interface, with no COM attribute, is an add-in too.
+    <Fact>
+    Public Sub PlainAddinIsListed()
+        Assert.Contains(GetType(PlainAddin), GetType(PlainAddin).Assembly.GetAddinsTypes)
+    End Sub
+
+    Public Class PlainAddin
+        Implements Extensibility.IDTExtensibility2
+        Public Sub OnConnection(Application As Object, ConnectMode As Extensibility.ext_ConnectMode, AddInInst As Object, ByRef custom As Array) Implements Extensibility.IDTExtensibility2.OnConnection
+        End Sub
+        Public Sub OnDisconnection(RemoveMode As Extensibility.ext_DisconnectMode, ByRef custom As Array) Implements Extensibility.IDTExtensibility2.OnDisconnection
+        End Sub
+    End Class
+
     ' The add-in keys, through the .reg text that RegisterAddin's keys mirror (no version key).
     <Theory>
     <InlineData(AddinKind.Excel, "Software\Microsoft\Office\Excel\Addins\")>

@@ -38,11 +38,13 @@ Public Class DotNETFrameworkVersions
           ' gives its own line.
           If name <> "" Then
             Ver &= OutV & Environment.NewLine
+            versionKey.Close()
             Continue For
           End If
 
           For Each subVKeyName In versionKey.GetSubKeyNames()
             Dim subVKey As RegistryKey = versionKey.OpenSubKey(subVKeyName)
+            OutV1 = ""
             name = CStr(subVKey.GetValue("Version", ""))
             If name <> "" Then
               ' When a subkey has no Version, sp keeps the value from the parent or the previous
@@ -63,7 +65,9 @@ Public Class DotNETFrameworkVersions
 
             ' OutV from the parent key is placed in front of every subkey line.
             Ver &= OutV & OutV1 & Environment.NewLine
+            subVKey.Close()
           Next
+          versionKey.Close()
         End If
       Next
 

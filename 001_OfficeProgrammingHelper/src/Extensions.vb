@@ -309,8 +309,8 @@ Public Module Extensions
           If Not exportedType.IsInterface AndAlso Not exportedType.IsAbstract AndAlso Not exportedType.IsGenericTypeDefinition Then
             If hasProgID OrElse isComVisible OrElse hasClassInterfaceAttribute Then
               Yield exportedType
-            Else
-              IsIDTExtensibility(exportedType)
+            ElseIf IsIDTExtensibility(exportedType) Then
+              Yield exportedType
             End If
           End If
         Next

@@ -38,6 +38,9 @@ Class Form1
                 Exit Sub
             End If
             DoAction()
+            ' OK enabled again without the countdown: DoAction stopped early (Option page, missing
+            ' list, failed check) and the form stays open.
+            If cmdOK.Enabled AndAlso Not IsReadyToClose Then Exit Sub
             IsClosing = True
             Close()
         Catch ex As Exception
@@ -452,12 +455,12 @@ Class Form1
             RunCommand = cmdRegister
             DLLTextBox.Clear()
         End If
-        ' OK is enabled only when one of the fixed library options is checked.
+        ' OK is enabled when one of the fixed library options is checked, or a chosen library.
         cmdOK.Enabled = ctlDefaultLibrariesList.Checked OrElse
                         ctlOfficeProgramingHelper.Checked OrElse
                         ctlNumberToText.Checked OrElse
                         ctlMolecularWeightCalculator.Checked OrElse
-                        (ctlDefaultLibrariesList.Checked AndAlso
+                        (ctlDLL.Checked AndAlso
                          Not String.IsNullOrEmpty(DLLTextBox.Text))
     End Sub
 
@@ -471,7 +474,7 @@ Class Form1
                         ctlOfficeProgramingHelper.Checked OrElse
                         ctlNumberToText.Checked OrElse
                         ctlMolecularWeightCalculator.Checked OrElse
-                        (ctlDefaultLibrariesList.Checked AndAlso
+                        (ctlDLL.Checked AndAlso
                          Not String.IsNullOrEmpty(DLLTextBox.Text))
     End Sub
 

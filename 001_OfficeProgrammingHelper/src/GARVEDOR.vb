@@ -358,6 +358,7 @@ Public Class VBAText
             ' ends the text and any NUL inside sText cuts the measurement there.
             DrawText(g.GetHdc(), sText & vbNullChar, -1, rc, DrawTextFormatFlag)
             g.ReleaseHdc()
+            g.Dispose()
 
             GetTextHeight = (rc.Bottom - rc.Top)
         Catch ex As Exception : If _ErrMsg.ErrMsg(ex) Then Debugger.Break()
@@ -457,6 +458,7 @@ Public Class VBAFile
             If String.IsNullOrEmpty(Url) Then Return ""
             If Not Url.ToLower.StartsWith("file:/") Then Return Url
             If Url Like "file://localhost/*" Then Return Url.Substring("file://localhost/".Length).TrimStart("/"c).Replace("/", "\")
+            If Url Like "file://[!/]*" AndAlso Not Url Like "file://?:*" Then Return "\\" & Url.Substring("file://".Length).Replace("/", "\")
             Return Url.Substring("file:".Length).TrimStart("/"c).Replace("/", "\")
         Catch ex As Exception : If _ErrMsg.ErrMsg(ex) Then Debugger.Break()
             Return ""

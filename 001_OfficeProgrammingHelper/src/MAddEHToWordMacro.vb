@@ -36,8 +36,8 @@ Module MAddEHToWordMacro
             Dim mc = Recorder.VBAAddin
             If mc IsNot Nothing Then
                 If _ErrMsg.DebugInVisualStudio Then Stop
-                ' Index 1 is the first pane; with no open panes no module is changed.
-                If vbe IsNot Nothing Then If vbe.CodePanes.Count > 0 Then mc.AddErrorHandler(vbe.CodePanes.Item(1).CodeModule, True)
+                ' The selected pane gets the handler; with none no module is changed.
+                If vbe IsNot Nothing Then If vbe.ActiveCodePane IsNot Nothing Then mc.AddErrorHandler(vbe.ActiveCodePane.CodeModule, True)
 
             End If
         Catch ex As Exception

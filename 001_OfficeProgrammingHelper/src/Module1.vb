@@ -32,9 +32,8 @@ Module Module1
             Dim mc = Recorder.VBAAddin
             If mc IsNot Nothing Then
                 If _ErrMsg.DebugInVisualStudio Then Stop
-                ' Only the first code pane gets the handler, as the collection is 1-based; with no
-                ' panes nothing is changed.
-                If vbe IsNot Nothing Then If vbe.CodePanes.Count > 0 Then mc.AddErrorHandler(vbe.CodePanes.Item(1).CodeModule, True)
+                ' The selected code pane gets the handler; with none nothing is changed.
+                If vbe IsNot Nothing Then If vbe.ActiveCodePane IsNot Nothing Then mc.AddErrorHandler(vbe.ActiveCodePane.CodeModule, True)
 
             End If
         Catch ex As Exception

@@ -144,9 +144,9 @@ Public Class OfficeVersion
         ' Bitness is set only when exactly one of the two keys exists. With both or neither,
         ' the earlier value stands.
         If Reg32 AndAlso Not Reg64 Then
-            Is64BitOffice = TriState.True
-        ElseIf Reg64 AndAlso Not Reg32 Then
             Is64BitOffice = TriState.False
+        ElseIf Reg64 AndAlso Not Reg32 Then
+            Is64BitOffice = TriState.True
         End If
         Dim oWordApp As Object = Nothing
         Dim bWASStarted As Boolean
@@ -210,7 +210,7 @@ Public Class OfficeVersion
 
     Friend Function GetOfficeVersion() As String
 
-        GetOfficeVersion = If(OfficeVerMajor = 0, "", OfficeVerFix(OfficeVerMajor))
+        GetOfficeVersion = If(OfficeVerMajor = 0, "", OfficeVerFix(VersionKey))
 
 
     End Function

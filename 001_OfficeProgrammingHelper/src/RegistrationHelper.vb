@@ -759,7 +759,7 @@ Public Class RegistrationHelper
 
                 Debugger.Break()
             End If
-            Return ESuccess.Success
+            Return ESuccess.Fail
         End Try
     End Function
     ''' <summary>
@@ -854,9 +854,11 @@ Public Class RegistrationHelper
                 Return ESuccess.Fail
             End If
 
-            Dim reg = Registry.CurrentUser.CreateSubKey("Software\Microsoft\VisualStudio\" + VisualStudioVersion)
+            Dim reg = Registry.CurrentUser.OpenSubKey("Software\Microsoft\VisualStudio\" + VisualStudioVersion)
+            If reg Is Nothing Then Return ESuccess.Fail
             Dim VSPath As String = CStr(reg.GetValue("VisualStudioLocation"))
             reg.Close()
+            If String.IsNullOrEmpty(VSPath) Then Return ESuccess.Fail
             If Not Directory.Exists(VSPath + "\Addins") Then
                 Directory.CreateDirectory(VSPath + "\Addins")
             End If
@@ -1052,6 +1054,7 @@ Public Class RegistrationHelper
                 Return DefaultVer
             End If
             Dim Versions As String() = SoftwareMicrosoftOfficeKey.GetSubKeyNames
+            SoftwareMicrosoftOfficeKey.Close()
             If Versions.Length = 0 Then
                 Return DefaultVer
             End If

@@ -96,11 +96,14 @@ Imports System.Windows.Forms
                 ' as 'it''s'.
                 oRs.FindFirst("Section = '" & Replace(Section, "'", "''") & "' AND Key = '" & Replace(Key, "'", "''") & "'")
                 If oRs.NoMatch Then
+                    oRs.Close()
                     Return DefaultValue
                 ElseIf IsDBNull(oRs.Fields("Value").Value) Then
+                    oRs.Close()
                     Return DefaultValue
                 End If
-                Return oRs.Fields("Value").Value.ToString
+                Setting = oRs.Fields("Value").Value.ToString
+                oRs.Close()
             Catch ex As Exception
                 If (ErrMsg(ex)) Then Stop
                 Return ""
@@ -118,11 +121,14 @@ Imports System.Windows.Forms
             oRs = OpenRecordset("Setting")
             oRs.FindFirst("Section = '" & Replace(Section, "'", "''") & "' AND Key = '" & Replace(Key, "'", "''") & "'")
             If oRs.NoMatch Then
+                oRs.Close()
                 Return DefaultValue
             ElseIf IsDBNull(oRs.Fields("Value").Value) Then
+                oRs.Close()
                 Return DefaultValue
             End If
-            Return oRs.Fields("Value").Value.ToString
+            SettingGet = oRs.Fields("Value").Value.ToString
+            oRs.Close()
         Catch ex As Exception
             If (ErrMsg(ex)) Then Stop
             Return ""
@@ -153,6 +159,7 @@ Imports System.Windows.Forms
             oRs.Fields("Key").Value = Key
             oRs.Fields("Value").Value = Value
             oRs.Update()
+            oRs.Close()
         Catch ex As Exception
             If (ErrMsg(ex)) Then Stop
         End Try
@@ -237,7 +244,7 @@ Imports System.Windows.Forms
                 End If
             End If
             '-- check if the file is a database file
-            If Not sFile.EndsWith(".mdb") AndAlso Not sFile.EndsWith(".accdb") Then
+            If Not sFile.EndsWith(".mdb", StringComparison.OrdinalIgnoreCase) AndAlso Not sFile.EndsWith(".accdb", StringComparison.OrdinalIgnoreCase) Then
                 MsgBox("database file should be with .mdb or .accdb formats")
                 Exit Sub
             End If
@@ -271,7 +278,7 @@ Imports System.Windows.Forms
             End If
 
             If Dir(sFile) = "" Then Exit Sub
-            If Not sFile.EndsWith(".mdb") AndAlso Not sFile.EndsWith(".accdb") Then
+            If Not sFile.EndsWith(".mdb", StringComparison.OrdinalIgnoreCase) AndAlso Not sFile.EndsWith(".accdb", StringComparison.OrdinalIgnoreCase) Then
                 MsgBox("database file should be with .mdb or .accdb formats")
                 Exit Sub
             End If
@@ -315,7 +322,7 @@ Imports System.Windows.Forms
 
     Function IsTableOrQuery(sQuery As String) As String
         Try
-            If dbFail() Then Return False
+            If dbFail() Then Return ""
             Dim oIdx As Integer
             Dim sIsTableQuery As String
             sIsTableQuery = ""

@@ -19,9 +19,11 @@ Module Program
             FirstModule = Component.CodeModule : Exit For
         Next
         If FirstModule Is Nothing Then Console.WriteLine("Usage: AddinExample.exe <VBA module file>...") : Exit Sub
-        Dim Pane As CodePane = FirstModule.CodePane ' the user opens the module's code window
+        For Each Component As VBComponent In Word.VBE.ActiveVBProject.VBComponents
+            Dim Pane As CodePane = Component.CodeModule.CodePane ' the user opens each module's code window; the last is selected
+        Next
 
-        Console.WriteLine("== Module1.Main (add error handler to the first code pane of the running Word)")
+        Console.WriteLine("== Module1.Main (add error handler to the selected code pane of the running Word)")
         OfficeProgrammingHelper.Module1.Main()
         PrintModules(Word.VBE)
 

@@ -136,10 +136,11 @@ Namespace Addin
                 ProcedureText = Regex.Replace(ProcedureText, "On Error GoTo EH\b", "On Error GoTo ErrorHandler", RegexOptions.IgnoreCase)
                 ProcedureText = Regex.Replace(ProcedureText, "\bEH:", "ErrorHandler:")
 
-                ' Without Multiline, ^ anchors to the start of the whole procedure text, so only
-                ' an On Error line that is the very first line is read here.
+                ' The first On Error GoTo line to a named label gives this procedure's label;
+                ' without one the default is used.
+                ErrorHandlerLabel = "ErrorHandler"
                 Dim ErrThrough As Match = Regex.Match(ProcedureText, _
-    "^\d*:?\s*On\sError\sGoTo\s(?<EH>\w+)")
+    "^\d*:?\s*On\sError\sGoTo\s(?<EH>[A-Za-z]\w*)", RegexOptions.Multiline)
                 If ErrThrough IsNot Nothing AndAlso ErrThrough.Success AndAlso _
                     ErrThrough.Groups("EH") IsNot Nothing AndAlso _
                     Not String.IsNullOrEmpty(ErrThrough.Groups("EH").Value) Then
@@ -519,7 +520,7 @@ Namespace Addin
                         _ErrMsg.ErrMsg("m02", False, "", False)
                         AddErrorHandler(CodeModule, False)
                         System.Windows.Forms.Application.DoEvents()
-                    Catch
+                    Catch ex As Exception : If _ErrMsg.ErrMsg(ex) Then Stop
                     End Try
                 Next
                 MsgBox("Done")
