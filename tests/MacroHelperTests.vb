@@ -36,8 +36,8 @@ Public Class MacroHelperTests
         Assert.Equal(Hebrew, t.EncodingConvertByCodePage(s1255, 1255, 65001))
     End Sub
 
-    ' DrawText through the user32 stand-in. The collection runs the finalizers of the Graphics that
-    ' GetTextHeight made, which must not end the test run.
+    ' DrawText through the user32 stand-in. The collection runs any finalizer that GetTextHeight left
+    ' behind, which must not end the test run.
     <Fact>
     Public Sub GetTextHeight_LongTextWrapsHigherThanOneLine()
         Dim t As New VBAText(), fon As New Drawing.Font("DejaVu Sans", 10)
