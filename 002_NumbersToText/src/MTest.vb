@@ -1,7 +1,7 @@
 Module MTest
     Sub main()
         Try
-            Dim tmr As New NumberToArabicWords
+            Dim vNumberToArabicWords As New NumberToArabicWords
             ' Halts in the debugger only when _ErrMsg.DebugInVisualStudio returns True.
             If _ErrMsg.DebugInVisualStudio Then Stop
         Catch ex As Exception

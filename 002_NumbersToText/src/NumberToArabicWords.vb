@@ -115,24 +115,24 @@ Public Class NumberToArabicWords
                 ' example, 25 with a feminine unit under the default Fatha gives خمس then عشرين.
                 Case 20 To 99
                     Dim Units As Byte = Remainder99 Mod 10
-                    Dim TensInByd As Byte = CByte(Math.Truncate(Remainder99 / 10))
+                    Dim TensDigit As Byte = Remainder99 \ 10
                     Dim UnitsTensText As String = If(Units = 0, "", SmallNumbers(Units, UnitIsFemale))
-                    UnitsTensText = JoinWithAnd(UnitsTensText, Me.Tens(TensInByd))
+                    UnitsTensText = JoinWithAnd(UnitsTensText, Me.Tens(TensDigit))
                     TensAndUnits = JoinWithSpace(UnitsTensText, TensAndUnits, False)
             End Select
             ' Hundreds accepts only 1 to 9, so Remainder must stay below 1000. A larger value
             ' fails inside Hundreds, which returns "".
-            Dim Hundred99 As Byte = System.Convert.ToByte(Math.Truncate(Remainder \ 100))
+            Dim HundredsDigit As Byte = Remainder \ 100
             Dim Hundreds As String = ""
-            If Hundred99 > 0 Then
+            If HundredsDigit > 0 Then
                 ' For 200 the dual scale word is used. When words or a detached unit follow, it
                 ' takes the nunated form (مئتان, or مئتين under Kasra). Otherwise it takes the
                 ' construct form (مئتا or مئتي) that sits directly before the unit name.
-                If Hundred99 = 2 Then
+                If HundredsDigit = 2 Then
                     Dim AddUnitDual As Boolean = ((Remainder99 <> 0) OrElse (AddUnit))
                     Hundreds = Me.ScaleNumbers(0, Singularity.Dual, AddUnitDual)
                 Else
-                    Hundreds = Me.Hundreds(Hundred99)
+                    Hundreds = Me.Hundreds(HundredsDigit)
                 End If
                 If Remainder99 > 0 Then Hundreds &= Me.AndText
             End If
@@ -393,13 +393,13 @@ Public Class NumberToArabicWords
     ''' </summary>
     Protected Overrides Function ScaleNumbers(ByVal GroupLevel As Byte) As String
         Try
-            Static S As String() = _
+            Static aryNumbers As String() = _
                             New String() {"مائة", "ألف", "مليونَ", _
                                            "مليار", "تريليون", "كوادريليون", _
                                            "كوينتليون", "سكستيليون"}
             Select Case GroupLevel
-                Case 0 To S.Length - 1
-                    ScaleNumbers = S(GroupLevel)
+                Case 0 To aryNumbers.Length - 1
+                    ScaleNumbers = aryNumbers(GroupLevel)
                 Case Else
                     Throw New InvalidOperationException()
             End Select
@@ -460,13 +460,13 @@ Public Class NumberToArabicWords
 
     Protected Function PluralScaleNumbers(ByVal GroupLevel As Byte) As String
         Try
-            Static S As String() = _
+            Static aryNumbers As String() = _
                     New String() {"مئات", "آلاف", "ملايينَ", "بلايينَ"}
             ' Levels 0 to 3 have broken plurals in the table. Higher levels add ات, so level 4
             ' gives تريليونات.
             Select Case GroupLevel
                 Case 0 To 3
-                    PluralScaleNumbers = S(GroupLevel)
+                    PluralScaleNumbers = aryNumbers(GroupLevel)
                 Case Else
                     PluralScaleNumbers = ScaleNumbers(GroupLevel) & "ات"
             End Select
@@ -518,17 +518,17 @@ Public Class NumberToArabicWords
     ''' </summary>
     Protected Function MaleSmallNumbers(ByVal Index As Byte) As String
         Try
-            Static S As String() = _
+            Static aryNumbers As String() = _
                             New String() {"صفر", "واحد", "اثنان", "ثلاث", _
                                            "أربع", "خمس", "ست", "سبع", _
                                            "ثمان", "تسع", "عشر"}
             Select Case Index
                 Case 0 To 10
-                    MaleSmallNumbers = S(Index)
+                    MaleSmallNumbers = aryNumbers(Index)
                 Case 11
-                    MaleSmallNumbers = "أحد " & S(10)
+                    MaleSmallNumbers = "أحد " & aryNumbers(10)
                 Case 12
-                    MaleSmallNumbers = "إثنا " & S(10)
+                    MaleSmallNumbers = "إثنا " & aryNumbers(10)
                 Case Else
                     Throw New InvalidOperationException()
             End Select
@@ -645,11 +645,11 @@ Public Class NumberToArabicWords
     Protected Overrides Function AdjectiveSmallNumbers(ByVal Index As Byte) As String
 
         Try
-            Static AS1 As String() = {"", "أول", "ثاني", "ثالث", "رابع", "خامس", "سادس", "سابع", _
-                                       "ثامن", "تاسع", "عاشر", "حادي عشر"}
+            Static aryNumbers As String() = {"", "أول", "ثاني", "ثالث", "رابع", "خامس", "سادس", "سابع", _
+                                              "ثامن", "تاسع", "عاشر", "حادي عشر"}
             Select Case Index
-                Case 0 To 11 : Return AS1(Index)
-                Case 12 To 19 : Return AS1(Index - 10) & " عشر"
+                Case 0 To 11 : Return aryNumbers(Index)
+                Case 12 To 19 : Return aryNumbers(Index - 10) & " عشر"
                 Case Else : Throw New InvalidOperationException
             End Select
         Catch ex As Exception
@@ -690,10 +690,10 @@ Public Class NumberToArabicWords
     ''' </summary>
     Protected Overrides Function Hundreds(ByVal Index As Byte) As String
         Try
-            Static H1 As String() = {"", "مائة", "مئتان"}
+            Static aryNumbers As String() = {"", "مائة", "مئتان"}
             Select Case Index
-                Case 1, 2 : Return H1(Index)
-                Case 3 To 9 : Return MaleSmallNumbers(Index) & H1(1)
+                Case 1, 2 : Return aryNumbers(Index)
+                Case 3 To 9 : Return MaleSmallNumbers(Index) & aryNumbers(1)
                 Case Else : Throw New InvalidOperationException
             End Select
         Catch ex As Exception

@@ -215,8 +215,7 @@ Public Class NumberToWords
     Protected Overridable Function ThreeDigitGroupToWords(OriginalInteger As UInteger,
                                                 GroupLevel As Integer) As String
         Try
-            Dim aThreeDigitNumber = GetDigitsFromNumber(OriginalInteger, GroupLevel)
-            Return ThreeDigitGroupToWords(aThreeDigitNumber)
+            Return ThreeDigitGroupToWords(GetDigitsFromNumber(OriginalInteger, GroupLevel))
         Catch ex As Exception
             If _ErrMsg.ErrMsg(ex) Then Stop
             Return ""
@@ -234,8 +233,8 @@ Public Class NumberToWords
             If ThreeDigitNumber >= 1000 Then Throw New InvalidOperationException
 
             Dim aResult As String = ""
-            Dim hundredPart = CByte(Math.Truncate(ThreeDigitNumber \ 100))
-            Dim lastTwoDigits = CByte(Math.Truncate(ThreeDigitNumber Mod 100))
+            Dim hundredPart = CByte(ThreeDigitNumber \ 100)
+            Dim lastTwoDigits = CByte(ThreeDigitNumber Mod 100)
 
             If hundredPart <> 0 Then
                 aResult = Hundreds(hundredPart)
@@ -269,13 +268,13 @@ Public Class NumberToWords
     Protected Overridable Function SpiltToThreeDigitNumbers(
                     Number As UInteger) As UInteger()
         Try
-            Dim aResut As List(Of UInteger) = New List(Of UInteger)
+            Dim aResult As List(Of UInteger) = New List(Of UInteger)
             While Number > 0
-                Dim aThreeDigitNumber = Convert.ToUInt32(Math.Truncate(Number Mod 1000))
-                Number = CUInt(Math.Truncate(Number / 1000))
-                aResut.Add(aThreeDigitNumber)
+                Dim aThreeDigitNumber = Number Mod 1000UI
+                Number \= 1000UI
+                aResult.Add(aThreeDigitNumber)
             End While
-            Return aResut.ToArray
+            Return aResult.ToArray
         Catch ex As Exception
             If _ErrMsg.ErrMsg(ex) Then Stop
             Return Nothing
@@ -293,17 +292,12 @@ Public Class NumberToWords
     ''' </summary>
     Protected Overridable Function ConvertToWords(Number As UInteger) As String
         Try
-            Dim aResult As String = ""
             If Number = 0 Then Return NullText
             Dim threeDigitGroupNumbers = Me.SpiltToThreeDigitNumbers(Number)
             Dim aryWords As String() = Array.ConvertAll(Of UInteger, String)(threeDigitGroupNumbers, AddressOf ThreeDigitGroupToWords)
             Dim aBuilder As String = ""
 
             For index As Integer = threeDigitGroupNumbers.Length - 1 To 0 Step -1
-                Dim IsLast100Digit = _
-                        Not String.IsNullOrEmpty(aBuilder) _
-                        AndAlso threeDigitGroupNumbers(index) < 100 _
-                        AndAlso threeDigitGroupNumbers(index) > 0
                 ' Zero groups are skipped before the scale word is added, so 1000005 has no
                 ' "thousand".
                 If threeDigitGroupNumbers(index) = 0 Then Continue For
@@ -321,8 +315,7 @@ Public Class NumberToWords
                 aBuilder &= aryWords(index)
             Next
 
-            aResult = aBuilder
-            Return aResult
+            Return aBuilder
         Catch ex As Exception
             If _ErrMsg.ErrMsg(ex) Then Stop
             Return ""
@@ -353,8 +346,6 @@ Public Class NumberToWords
     ''' </summary>
     Public Overridable Function ConvertToWords(Number As Double) As String
         Try
-            Dim aResult As String = ""
-
             If Number = 0 Then Return NullText
             If Number < 0 Then Return NegativeText & " " & ConvertToWords(Math.Abs(Number))
 
@@ -398,8 +389,7 @@ Public Class NumberToWords
                 s &= " " & SuffixText
             End If
 
-            aResult = s
-            Return aResult
+            Return s
         Catch ex As Exception
             If _ErrMsg.ErrMsg(ex) Then Stop
             Return ""
