@@ -46,25 +46,16 @@ Public Class RegistrationHelper
     ''' For example, "C:\x\My.dll" gives "C:\x\My.tlb".
     ''' </summary>
     Public Function GetTLBFile(ByVal AssemblyPath As String) As String
-        Dim ba As String = Path.GetFileNameWithoutExtension(AssemblyPath)
-        Dim bb As String = Path.GetDirectoryName(AssemblyPath)
-
-        Return bb + "\" + Path.GetFileNameWithoutExtension(AssemblyPath) + ".tlb"
+        Return Path.GetDirectoryName(AssemblyPath) + "\" + Path.GetFileNameWithoutExtension(AssemblyPath) + ".tlb"
     End Function
 
     Public Function GetRegFile(ByVal AssemblyPath As String) As String
-        Dim ba As String = Path.GetFileNameWithoutExtension(AssemblyPath)
-        Dim bb As String = Path.GetDirectoryName(AssemblyPath)
-
-        Return bb + "\" + Path.GetFileNameWithoutExtension(AssemblyPath) + ".reg"
+        Return Path.GetDirectoryName(AssemblyPath) + "\" + Path.GetFileNameWithoutExtension(AssemblyPath) + ".reg"
     End Function
 
     Public Function GetUnRegFile(ByVal AssemblyPath As String) As String
-        Dim ba As String = Path.GetFileNameWithoutExtension(AssemblyPath)
-        Dim bb As String = Path.GetDirectoryName(AssemblyPath)
-
         ' For example, "C:\x\My.dll" gives "C:\x\My.un.reg".
-        Return bb + "\" + Path.GetFileNameWithoutExtension(AssemblyPath) + ".un.reg"
+        Return Path.GetDirectoryName(AssemblyPath) + "\" + Path.GetFileNameWithoutExtension(AssemblyPath) + ".un.reg"
     End Function
 
     ''' <summary>
@@ -190,7 +181,6 @@ Public Class RegistrationHelper
         Dim asmFileName As String = vAssembly.Location
         Dim asmNameWithoutExtension As String = Path.GetFileNameWithoutExtension(asmFileName)
         Dim tlbFile As String = GetTLBFile(asmFileName)
-        Dim regFile As String = GetRegFile(asmFileName)
         ClearGAC(asmNameWithoutExtension)
 
         'Delete TLB
@@ -215,10 +205,9 @@ Public Class RegistrationHelper
             Console.WriteLine()
             ShellAsAdmin(RegAsmCmdLine)
 
-            Dim NameWithoutExtension As String = asmNameWithoutExtension
             ' Uninstalling by simple name removes every cached version and public key token
             ' with that name.
-            Dim GACUtilCmdLine As String = GACUtilPath() + " /nologo /silent /u " + NameWithoutExtension
+            Dim GACUtilCmdLine As String = GACUtilPath() + " /nologo /silent /u " + asmNameWithoutExtension
             Console.WriteLine()
             ShellAsAdmin(GACUtilCmdLine)
         End If
@@ -296,8 +285,8 @@ Public Class RegistrationHelper
                     VersionKeys = New String() {"", CurrentOfficeVersionKey}
             End Select
 
-            For Each RawStr As String In VersionKeys
-                Dim vSubKey As String = Me.AddinSubKey(vType, vAddin, RawStr)
+            For Each VersionKey As String In VersionKeys
+                Dim vSubKey As String = Me.AddinSubKey(vType, vAddin, VersionKey)
                 'Delete "Super User"
                 Registry.CurrentUser.DeleteSubKeyEx(vSubKey)
 
@@ -634,8 +623,8 @@ Public Class RegistrationHelper
 
             ' Both the unversioned and the versioned path are removed from both hives,
             ' matching Unregister(Type).
-            For Each RawStr As String In VersionKeys
-                Dim vSubKey As String = Me.AddinSubKey(vType, vAddin, RawStr)
+            For Each VersionKey As String In VersionKeys
+                Dim vSubKey As String = Me.AddinSubKey(vType, vAddin, VersionKey)
 
                 RegistrationEntries.AppendLine(String.Format(vbCrLf &
                     "[-HKEY_CURRENT_USER\{0}]" & vbCrLf &
@@ -660,12 +649,12 @@ Public Class RegistrationHelper
             If Me.UseRegistrationServices Then
                 Try
                     _RegistrationServices.RegisterTypeForComClients(vType, vType.GUID)
-                Catch ex3 As Exception
-                    If _ErrMsg.ErrMsg(ex3) Then
+                Catch ex As Exception
+                    If _ErrMsg.ErrMsg(ex) Then
 
                         Debugger.Break()
                     End If
-                    Console.WriteLine(ex3.Message)
+                    Console.WriteLine(ex.Message)
                     Return ESuccess.Fail
                 End Try
             End If
@@ -812,7 +801,6 @@ Public Class RegistrationHelper
             End Select
 
             RegistrySubKey = Me.AddinSubKey(vType, vAddin)
-            AddinSubKey = Me.AddinSubKey(vType, vAddin)
             Dim reg = Registry.CurrentUser.CreateSubKey(RegistrySubKey)
             reg.SetValue("CommandLineSafe", 0, RegistryValueKind.DWord)
             reg.SetValue("LoadBehavior", 3, RegistryValueKind.DWord)
@@ -951,7 +939,6 @@ Public Class RegistrationHelper
             Dim asmFileName As String = vAssembly.Location
             Dim asmNameWithoutExtension As String = Path.GetFileNameWithoutExtension(asmFileName)
             Dim tlbFile As String = GetTLBFile(asmFileName)
-            Dim regFile As String = GetRegFile(asmFileName)
             WriteRegistrationEntries(vAssembly, Addins)
 
             If Me.UseCommandLine AndAlso MAdmin.IsRunsAsAdmin Then
@@ -969,8 +956,7 @@ Public Class RegistrationHelper
                     Console.WriteLine()
                     ShellAsAdmin(RegAsmCmdLine)
 
-                    Dim NameWithoutExtension As String = asmNameWithoutExtension
-                    Dim GACUtilUninstallCmdLine As String = GACUtilPath() + " /nologo /silent /u " + NameWithoutExtension
+                    Dim GACUtilUninstallCmdLine As String = GACUtilPath() + " /nologo /silent /u " + asmNameWithoutExtension
                     Console.WriteLine()
                     ShellAsAdmin(GACUtilUninstallCmdLine)
                 End If
@@ -1145,7 +1131,7 @@ Public Class RegistrationHelper
         Try
             'Or as an Assembly display name
             If vAssemblyToRegister Is Nothing Then vAssemblyToRegister = Assembly.Load(asmFile)
-        Catch ex2 As Exception
+        Catch ex As Exception
         End Try
         Return vAssemblyToRegister
 
