@@ -13,7 +13,7 @@ Class Form1
     Private Const DefaultLibrariesList = "DLLs.txt"
     Public vTextBoxWriter As TextBoxWriter
     Private CommandAction As String
-    Private _OldInstanceHandleAvailable As Boolean
+    Private _SecondInstance As Boolean
     Private IsReadyToClose As Boolean
 
     Private Sub cmdOK_Click(sender As Object, e As EventArgs) Handles cmdOK.Click
@@ -104,7 +104,7 @@ Class Form1
         ' A single token is normalised so it can be split at the first space. A verb such as "r"
         ' becomes "r " with an empty DLL. Any other token, including an empty one, becomes
         ' "Register <token>", so RunCommand is never empty after this.
-        If Not RunCommand.Contains(" ") Then ' when uesed only one parameter
+        If Not RunCommand.Contains(" ") Then ' when used only one parameter
             Select Case RunCommand
                 Case cmdRegister, "r", "i", cmdUnregister, "u", cmdDebug, "d"
                     RunCommand &= " "
@@ -161,9 +161,7 @@ Class Form1
     Public Shared ReadOnly Property ReleaseExecutablePath As String
         Get
             If String.IsNullOrEmpty(_ReleaseExecutablePath) Then
-                _ReleaseExecutablePath = Application.ExecutablePath
-                _ReleaseExecutablePath = IO.Path.GetFileName(_ReleaseExecutablePath)
-                _ReleaseExecutablePath = ReleaseStartupPath & "\" & _ReleaseExecutablePath
+                _ReleaseExecutablePath = ReleaseStartupPath & "\" & IO.Path.GetFileName(Application.ExecutablePath)
             End If
             Return _ReleaseExecutablePath
         End Get
@@ -171,12 +169,12 @@ Class Form1
     Private Shared _ReleaseExecutablePath As String
     Private Property SecondInstance As Boolean
         Get
-            Return _OldInstanceHandleAvailable
+            Return _SecondInstance
         End Get
         Set(value As Boolean)
             ' Marking the second instance also minimises the window.
             If value Then Me.WindowState = FormWindowState.Minimized
-            _OldInstanceHandleAvailable = value
+            _SecondInstance = value
         End Set
     End Property
     Public Sub DoAction()
@@ -201,8 +199,7 @@ Class Form1
             End If
         End If
         cmdOK.Enabled = False
-        Dim Content As String()
-        Content = Nothing
+        Dim Content As String() = Nothing
         TabControl1.SelectedTab = OutputPage
         Const OK = " > OK"
         Console.WriteLine("Microsoft .NET Framework 4" & OK)
@@ -242,7 +239,7 @@ Class Form1
             Content = IO.File.ReadAllLines(ReleaseStartupPath & "\DLLs.txt")
         End If
 
-        Dim VBARegister = New OfficeVersion
+        Dim vOfficeVersion = New OfficeVersion
         For Each vDLL As String In Content
             If String.IsNullOrEmpty(vDLL) Then Continue For
             ' Blank lines and lines starting with ";", "#" or "'" are comments.
@@ -252,11 +249,11 @@ Class Form1
             ' "?" lines are prerequisite checks: MS Office, PIA, VBA or Ex. Tabs, spaces and "?"
             ' are trimmed first, and unknown names are ignored.
             If vDLL.StartsWith("?") Then ' request
-                Dim Req = vDLL.Trim((ChrW(9) & " ?").ToCharArray)
+                Dim Req = vDLL.Trim((vbTab & " ?").ToCharArray)
                 Select Case Req
                     Case "MS Office"
                         Console.Write("MS Office")
-                        Dim OfficeVersion = VBARegister.GetOfficeVersion
+                        Dim OfficeVersion = vOfficeVersion.GetOfficeVersion
                         If Not String.IsNullOrEmpty(OfficeVersion) Then
                             Console.WriteLine(Environment.NewLine &
                                 "Installed Office Version: " &
@@ -267,7 +264,7 @@ Class Form1
                         End If
                     Case "PIA"
                         Console.Write("Office .Net Programmability Support")
-                        If VBARegister.PIAInstalled Then
+                        If vOfficeVersion.PIAInstalled Then
                             Console.WriteLine(OK)
                         ElseIf ExitOnConditionFail() Then
                             cmdOK.Enabled = True
@@ -275,7 +272,7 @@ Class Form1
                         End If
                     Case "VBA"
                         Console.Write("Visual Basic for Applications")
-                        If VBARegister.VBEIstalled Then
+                        If vOfficeVersion.VBEInstalled Then
                             Console.WriteLine(OK)
                         ElseIf ExitOnConditionFail() Then
                             cmdOK.Enabled = True
@@ -283,7 +280,7 @@ Class Form1
                         End If
                     Case "Ex"
                         Console.Write("Visual Basic for Applications Extensibility Library")
-                        If VBARegister.ExtensibilityInstalled Then
+                        If vOfficeVersion.ExtensibilityInstalled Then
                             Console.WriteLine(OK)
                         ElseIf ExitOnConditionFail() Then
                             cmdOK.Enabled = True
@@ -298,8 +295,7 @@ Class Form1
                 Dim DLLName = DLLInfo(0)
                 Dim Version = If(UBound(DLLInfo) >= 2, DLLInfo(2), "")
                 Dim ProgId = If(UBound(DLLInfo) >= 1, DLLInfo(1), "")
-                Dim DirToSearch = ""
-                DirToSearch = IO.Path.GetDirectoryName(DLLName)
+                Dim DirToSearch = IO.Path.GetDirectoryName(DLLName)
                 ' A bare file name is resolved against ReleaseStartupPath. A name containing "\" or
                 ' "/" is used as given.
                 If String.IsNullOrEmpty(DirToSearch) Then
@@ -348,8 +344,8 @@ Class Form1
                 Console.WriteLine("Starting 64 mod")
                 ' The 64-bit build is found by swapping "x86" for "x64" anywhere in the release
                 ' path, so "...\x86\Helper.exe" becomes "...\x64\Helper.exe".
-                Dim Sp2 = ReleaseExecutablePath.Replace("x86", "x64")
-                If System.IO.File.Exists(Sp2) Then
+                Dim X64ExecutablePath = ReleaseExecutablePath.Replace("x86", "x64")
+                If System.IO.File.Exists(X64ExecutablePath) Then
                     ' The relaunch command is rebuilt from the verb and the selected option, not
                     ' from the original arguments. With no option checked, nothing is relaunched.
                     Dim Verb = If(RunCommand.StartsWith(cmdUnregister), cmdUnregister, cmdRegister)
@@ -368,18 +364,18 @@ Class Form1
                         RunCommand = ""
                     End If
                     If Not SecondInstance AndAlso Not String.IsNullOrEmpty(RunCommand) Then
-                        Dim PSI2 = New ProcessStartInfo With {
+                        Dim StartInfo = New ProcessStartInfo With {
                             .UseShellExecute = False,
                             .WorkingDirectory = My.Application.Info.DirectoryPath,
-                            .FileName = Sp2
+                            .FileName = X64ExecutablePath
                         }
                         Dim h = Me.OutputTextBox.Handle.ToInt32
                         ' This argument layout must match the parsing in New: the prefix, then the
                         ' handle as an integer, then "*", then the verb and the library.
-                        PSI2.Arguments = cmdSecondInstance & h & "*" & Verb & " " & RunCommand
-                        Dim p2 = Process.Start(PSI2)
+                        StartInfo.Arguments = cmdSecondInstance & h & "*" & Verb & " " & RunCommand
+                        Dim X64Process = Process.Start(StartInfo)
                         ' This blocks the UI thread until the 64-bit run ends.
-                        p2.WaitForExit()
+                        X64Process.WaitForExit()
                     End If
                 Else
                     If DebugInVisualStudio() Then Stop
@@ -433,14 +429,14 @@ Class Form1
         Console.ForegroundColor = ConsoleColor.DarkRed
         Console.WriteLine()
         Console.WriteLine("Not detected, please install it and try again")
-        Dim z As New ConsoleKeyInfo
-        Do Until "YyNn".Contains(z.KeyChar)
+        Dim KeyInfo As New ConsoleKeyInfo
+        Do Until "YyNn".Contains(KeyInfo.KeyChar)
             Console.WriteLine("Type Y to continue or N to exit and display help?")
-            z = Console.ReadKey
+            KeyInfo = Console.ReadKey
             Console.WriteLine()
         Loop
         Console.ForegroundColor = ConsoleColor.DarkGreen
-        If z.KeyChar.ToString.ToLower = "n" Then
+        If KeyInfo.KeyChar.ToString.ToLower = "n" Then
             ShellHelp()
             Return True
         End If
@@ -532,7 +528,7 @@ Class Form1
     ''' <summary>
     ''' Checked is not tested here, so this also runs when the option is unchecked.
     ''' </summary>
-    Private Sub ctlDefaultLibraryList_CheckedChanged(sender As Object, e As EventArgs) Handles ctlDefaultLibrariesList.CheckedChanged
+    Private Sub ctlDefaultLibrariesList_CheckedChanged(sender As Object, e As EventArgs) Handles ctlDefaultLibrariesList.CheckedChanged
         DLL = DefaultLibrariesList
         cmdOK.Enabled = True
     End Sub

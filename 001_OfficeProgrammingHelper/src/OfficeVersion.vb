@@ -26,18 +26,17 @@ Public Class OfficeVersion
     ''' </summary>
     Public Readonly Is64BitOffice As TriState
 
-    Private Sub Determine_OfficeVersion_2()
+    Private Sub DetermineOfficeVersion()
         Dim RegistryKeyString As String
-        Dim CurCurVerRegistryKey As Microsoft.Win32.RegistryKey
+        Dim CurVerRegistryKey As Microsoft.Win32.RegistryKey
         Dim RegistryString As String
         Dim OfficeVer As String
 
         RegistryKeyString = "\Excel.Application\CurVer"
-        CurCurVerRegistryKey = Nothing
-        CurCurVerRegistryKey = Registry.ClassesRoot.OpenSubKey(RegistryKeyString, False)
+        CurVerRegistryKey = Registry.ClassesRoot.OpenSubKey(RegistryKeyString, False)
 
-        If Not CurCurVerRegistryKey Is Nothing Then
-            RegistryString = CurCurVerRegistryKey.GetValue(String.Empty)
+        If Not CurVerRegistryKey Is Nothing Then
+            RegistryString = CurVerRegistryKey.GetValue(String.Empty)
             ' Keeps the text after the last dot, so "Excel.Application.14" gives "14".
             OfficeVer = RegistryString.Substring(RegistryString.LastIndexOf(".") + 1)
 
@@ -151,7 +150,7 @@ Public Class OfficeVersion
         Dim oWordApp As Object = Nothing
         Dim bWASStarted As Boolean
         Dim WordVer As String
-        Dim Path2 As String
+        Dim WordPath As String
         Dim iType As BinaryType
 
         'Continue trying to find Office
@@ -174,7 +173,7 @@ Public Class OfficeVersion
 
         If Not oWordApp Is Nothing Then
             WordVer = oWordApp.Version
-            Path2 = oWordApp.Path() & "\WinWord.exe"
+            WordPath = oWordApp.Path() & "\WinWord.exe"
             ' False is passed as SaveChanges, so the launched instance closes without saving.
             If bWASStarted Then oWordApp.Quit(False)
             oWordApp = Nothing
@@ -182,9 +181,8 @@ Public Class OfficeVersion
 
             'Determine if the office directory contains 64-bit binaries.
             If Is64BitOffice = TriState.UseDefault Then
-                GetBinaryType(Path2, iType)
-                ' 0 is SCS_32BIT_BINARY.
-                If CInt(iType) = 0 Then
+                GetBinaryType(WordPath, iType)
+                If iType = BinaryType.SCS_32BIT_BINARY Then
                     Is64BitOffice = TriState.False
                 End If
                 If iType = BinaryType.SCS_64BIT_BINARY Then
@@ -255,9 +253,7 @@ Public Class OfficeVersion
     End Function
 
     Private Function AssemblyLoad(ByVal sAssemblyName As String) As Boolean
-        Dim bResult As Boolean = False
-
-        Return bResult
+        Return False
     End Function
 
 
@@ -382,7 +378,7 @@ Public Class OfficeVersion
 
     End Function
 
-    Public Function VBEIstalled() As Boolean
+    Public Function VBEInstalled() As Boolean
         If InGAC("Microsoft.Vbe.Interop") Then
             Return True
         Else
