@@ -83,8 +83,6 @@ Public Class OfficeSharedAddin
 			If oVBE Is Nothing Then
 				Exit Sub
 			End If
-			Dim t As Microsoft.Vbe.Interop.VBE = CType(oVBE, Microsoft.Vbe.Interop.VBE)
-
 			' The editor helper is shut down only when no editor add-ins remain loaded.
 			If Application.VBE.Addins.Count = 0 Then
 				_VBAAddin.OnEnd()

@@ -53,7 +53,7 @@ Namespace Addin
 
         Private Const scOption As String = "Option"
         Private Const TabSize As Byte = 4
-        Private Const StartTaps As Byte = 2
+        Private Const StartTabs As Byte = 2
         Private Function PreSpaces(ByVal CurrentPreCodeTabs As Integer, Optional ByVal CurrentLineNumber As Integer = 0) As String
             ' A negative tab count is treated as zero.
             If CurrentPreCodeTabs < 0 Then CurrentPreCodeTabs = 0
@@ -111,11 +111,11 @@ Namespace Addin
                 ' When GetProcedures returns Nothing, this For Each throws, and the Catch below
                 ' returns the module text unchanged.
                 For Each Procedure As String In Procedures
-                    Dim i As String = If(Procedure = "", "", AddErrorHandlerToProcedure(ModuleOrClassName, Procedure))
+                    Dim NewProcedure As String = If(Procedure = "", "", AddErrorHandlerToProcedure(ModuleOrClassName, Procedure))
                     ' "-" is the failure result of AddErrorHandlerToProcedure. A single failing
                     ' procedure leaves the whole module unchanged.
-                    If i = "-" Then Return ModuleOrClassText
-                    sReturn &= i
+                    If NewProcedure = "-" Then Return ModuleOrClassText
+                    sReturn &= NewProcedure
                     System.Windows.Forms.Application.DoEvents()
                 Next
                 ' The string is used as a character set, so any trailing spaces, CR and LF are
@@ -154,7 +154,7 @@ Namespace Addin
                 ' together with the next line. Groups: Pre holds everything before the header;
                 ' Code holds the leading setup lines, then ActiveCode, then an optional existing
                 ' handler block; Footer holds everything after End.
-                Dim sP As String = "\A(?<Pre>.*)" & vbCrLf & _
+                Dim sPattern As String = "\A(?<Pre>.*)" & vbCrLf & _
                     "^(?-s:\s*)?(?<Declaration>" & _
                  "((Public|Private|Friend)\s)?(Static\s)?" & vbCrLf & _
                 "(?<Type>Sub|Function|Property)" & _
@@ -180,7 +180,7 @@ Namespace Addin
                             RegexOptions.ExplicitCapture Or _
                             RegexOptions.Singleline Or _
                             RegexOptions.IgnorePatternWhitespace
-                Static prepRegex As New Regex(sP, RegOptions)
+                Static prepRegex As New Regex(sPattern, RegOptions)
                 Dim ProcedureMatch As Match = prepRegex.Match(ProcedureText)
 
                 If ProcedureMatch Is Nothing OrElse Not ProcedureMatch.Success Then
@@ -204,7 +204,7 @@ Namespace Addin
         RegexOptions.ExplicitCapture
 
                 Static GoToDetect As New Regex("\bGoTo\s\d+", RegOptions)
-                Static ErrThrougDetect As New Regex("On\sError\sGoTo", RegOptions)
+                Static ErrThroughDetect As New Regex("On\sError\sGoTo", RegOptions)
 
 
                 ' Groups(0) is the whole match, not Pre. This is the text returned when the
@@ -213,7 +213,7 @@ Namespace Addin
                 If Not String.IsNullOrEmpty(sInputPre) Then
                     If sInputPre.Trim(" " & vbCrLf) <> Nothing AndAlso _
                     Not GoToDetect.IsMatch(sInputPre) AndAlso _
-                    Not ErrThrougDetect.IsMatch(sInputPre) Then
+                    Not ErrThroughDetect.IsMatch(sInputPre) Then
                         If sInputPre.Contains("'No Error Handler") Then
                             Return sInputPre
                         End If
@@ -221,14 +221,14 @@ Namespace Addin
                 End If
 
 
-                Dim ExHCodeG As Group = ProcedureMatch.Groups("ActiveCode")
+                Dim ActiveCodeG As Group = ProcedureMatch.Groups("ActiveCode")
                 Dim CodeG As Group = ProcedureMatch.Groups("Code")
 
                 If CodeG Is Nothing OrElse String.IsNullOrEmpty(CodeG.Value) Then
                     Return sInputPre
                 End If
 
-                If ExHCodeG Is Nothing OrElse String.IsNullOrEmpty(ExHCodeG.Value) Then
+                If ActiveCodeG Is Nothing OrElse String.IsNullOrEmpty(ActiveCodeG.Value) Then
                     Return sInputPre
                 End If
 
@@ -268,9 +268,9 @@ Namespace Addin
                     Space(8) & "Debug.Assert False" & vbNewLine & _
                     ErrorMsgBoxLine
 
-                ' Indent is counted in tabs of TabSize spaces. StartTaps 2 is 8 columns, the same
+                ' Indent is counted in tabs of TabSize spaces. StartTabs 2 is 8 columns, the same
                 ' width as the Space(8) used on the handler lines.
-                Dim PreSp As Integer = StartTaps
+                Dim PreSp As Integer = StartTabs
                 ' The Static regexes in the loop are built with these options on their first use
                 ' only.
                 RegOptions = RegOptions Or RegexOptions.Multiline Or RegexOptions.Singleline
@@ -361,9 +361,9 @@ Namespace Addin
                                 CurrentLineNumber = 0
                             End If
                         ' A closer moves the indent back one level before it is written, but never
-                        ' below StartTaps.
+                        ' below StartTabs.
                         Case "End If", "End Select", "End With", "Next", "Loop", "Wend"
-                            If PreSp > StartTaps Then PreSp -= 1
+                            If PreSp > StartTabs Then PreSp -= 1
                             CurrentPreCodeTabs = PreSp
                             CurrentLineNumber = 0
                         ' Case and Else branches sit one level out from the code inside them.
@@ -451,7 +451,7 @@ Namespace Addin
                     End If
                     If Not CodeString.Contains(OnErrorRow) AndAlso _
         Not CodeString.Contains("On Error Resume Next") Then
-                        ActiveLines(0) = PreSpaces(StartTaps) & OnErrorRow & vbNewLine & ActiveLines(0)
+                        ActiveLines(0) = PreSpaces(StartTabs) & OnErrorRow & vbNewLine & ActiveLines(0)
                     End If
                 End If
 
@@ -576,7 +576,7 @@ Namespace Addin
         Private Function AddToAddInCommandBar(ByVal sCaption As String) As CommandBarButton
             Try
                 If Application Is Nothing Then Return Nothing
-                Dim RitMenyL As CommandBarButton = Nothing
+                Dim Button As CommandBarButton = Nothing
                 Dim CommandsContainer As CommandBar = Nothing
                 Try
                     CommandsContainer = Application.CommandBars("Add-Ins")
@@ -602,7 +602,7 @@ Namespace Addin
                     For Each co As CommandBarControl In CommandsContainer.Controls
                         If co.Caption = sCaption AndAlso _
                         co.Type = MsoControlType.msoControlButton Then
-                            RitMenyL = co
+                            Button = co
                             Exit For
                         End If
                     Next
@@ -611,9 +611,9 @@ Namespace Addin
                     _ErrMsg.ErrMsg(ex)
                     Return Nothing
                 End Try
-                If RitMenyL Is Nothing Then
+                If Button Is Nothing Then
                     Try
-                        RitMenyL = _
+                        Button = _
                         CType(CommandsContainer.Controls. _
 Add(Type:=MsoControlType.msoControlButton),  _
 CommandBarButton)
@@ -623,12 +623,12 @@ CommandBarButton)
                         Return Nothing
                     End Try
                 End If
-                If RitMenyL IsNot Nothing Then
-                    RitMenyL.Caption = sCaption
-                    RitMenyL.Visible = True
-                    RitMenyL.Enabled = True
+                If Button IsNot Nothing Then
+                    Button.Caption = sCaption
+                    Button.Visible = True
+                    Button.Enabled = True
                 End If
-                Return RitMenyL
+                Return Button
             Catch ex As Exception
                 If _ErrMsg.ErrMsg(ex) Then Stop
             End Try
