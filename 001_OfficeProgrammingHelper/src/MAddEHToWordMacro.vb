@@ -8,7 +8,7 @@ Module MAddEHToWordMacro
     ''' </summary>
     Sub AddEHToWordMacro()
         Try
-            Dim Recorder As New OfficeProgrammingHelper.Addin.OfficeSharedAddin
+            Dim OfficeAddin As New OfficeProgrammingHelper.Addin.OfficeSharedAddin
             Dim wordApp As Word.Application = Nothing
             Try
                 ' GetObject throws when no Word instance is running; the empty Catch turns that
@@ -25,19 +25,17 @@ Module MAddEHToWordMacro
                 Exit Sub
             End If
             If wordApp.ShowVisualBasicEditor = False Then wordApp.ShowVisualBasicEditor = True
-            Dim N As String = wordApp.Name
-            Dim V As String = wordApp.Version
             Dim vbe As Microsoft.Vbe.Interop.VBE = wordApp.VBE
             ' This stops only when debugging in Visual Studio; otherwise the run goes on and the
             ' check below skips adding the handler.
             If vbe Is Nothing Then If _ErrMsg.DebugInVisualStudio Then Stop
-            Recorder.IgnoreControl = True
-            Recorder.OnConnection(wordApp, Extensibility.ext_ConnectMode.ext_cm_External, Nothing, Nothing)
-            Dim mc = Recorder.VBAAddin
-            If mc IsNot Nothing Then
+            OfficeAddin.IgnoreControl = True
+            OfficeAddin.OnConnection(wordApp, Extensibility.ext_ConnectMode.ext_cm_External, Nothing, Nothing)
+            Dim vVBAAddin = OfficeAddin.VBAAddin
+            If vVBAAddin IsNot Nothing Then
                 If _ErrMsg.DebugInVisualStudio Then Stop
                 ' The selected pane gets the handler; with none no module is changed.
-                If vbe IsNot Nothing Then If vbe.ActiveCodePane IsNot Nothing Then mc.AddErrorHandler(vbe.ActiveCodePane.CodeModule, True)
+                If vbe IsNot Nothing Then If vbe.ActiveCodePane IsNot Nothing Then vVBAAddin.AddErrorHandler(vbe.ActiveCodePane.CodeModule, True)
 
             End If
         Catch ex As Exception

@@ -5,7 +5,7 @@ Imports Microsoft.Office.Interop
 Module Module1
     Sub Main()
         Try
-            Dim Recorder As New OfficeProgrammingHelper.Addin.OfficeSharedAddin
+            Dim OfficeAddin As New OfficeProgrammingHelper.Addin.OfficeSharedAddin
             Dim wordApp As Word.Application = Nothing
             Try
                 ' GetObject without a path throws when Word is not running; the empty Catch leaves
@@ -23,17 +23,15 @@ Module Module1
             End If
             ' The editor is shown before VBE and its code panes are read.
             If wordApp.ShowVisualBasicEditor = False Then wordApp.ShowVisualBasicEditor = True
-            Dim N As String = wordApp.Name
-            Dim V As String = wordApp.Version
             Dim vbe As Microsoft.Vbe.Interop.VBE = wordApp.VBE
             If vbe Is Nothing Then Stop
-            Recorder.IgnoreControl = True
-            Recorder.OnConnection(wordApp, Extensibility.ext_ConnectMode.ext_cm_External, Nothing, Nothing)
-            Dim mc = Recorder.VBAAddin
-            If mc IsNot Nothing Then
+            OfficeAddin.IgnoreControl = True
+            OfficeAddin.OnConnection(wordApp, Extensibility.ext_ConnectMode.ext_cm_External, Nothing, Nothing)
+            Dim vVBAAddin = OfficeAddin.VBAAddin
+            If vVBAAddin IsNot Nothing Then
                 If _ErrMsg.DebugInVisualStudio Then Stop
                 ' The selected code pane gets the handler; with none nothing is changed.
-                If vbe IsNot Nothing Then If vbe.ActiveCodePane IsNot Nothing Then mc.AddErrorHandler(vbe.ActiveCodePane.CodeModule, True)
+                If vbe IsNot Nothing Then If vbe.ActiveCodePane IsNot Nothing Then vVBAAddin.AddErrorHandler(vbe.ActiveCodePane.CodeModule, True)
 
             End If
         Catch ex As Exception
