@@ -165,10 +165,10 @@ Public Module Extensions
       ' TypeDescriptor is tried first so that components return design-time property values.
       ' Late binding through CallByName is the fallback. A null value and a failure both return
       ' Nothing.
-      Dim properties1 As System.ComponentModel.PropertyDescriptor = System.ComponentModel.TypeDescriptor.GetProperties(ComponentObject)(propName)
-      If properties1 IsNot Nothing Then
+      Dim Descriptor As System.ComponentModel.PropertyDescriptor = System.ComponentModel.TypeDescriptor.GetProperties(ComponentObject)(propName)
+      If Descriptor IsNot Nothing Then
         Try
-          Return (properties1.GetValue(ComponentObject))
+          Return (Descriptor.GetValue(ComponentObject))
         Catch e As Exception
           Return (Nothing)
         End Try
